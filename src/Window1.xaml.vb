@@ -21,7 +21,7 @@ Public Class Window1
     Private Sub save_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles save.Click
         My.Computer.Registry.SetValue(KeyBase & Format(RegSubNum, "0000") & "\Settings", "OperatingMode", MainWin.OpMode.SelectedIndex + 1)
 
-        Dim BufSzParam As Double
+        Dim BufSzParam As Integer
 
         ' Keep this table in the same order as the BufSz items and the load-time table.
         Select Case MainWin.BufSz.SelectedIndex
